@@ -1,0 +1,2 @@
+Class About
+End Class
