@@ -26,10 +26,10 @@ Partial Public Class MainWindow
     Private ReadOnly ports() As Integer = {80, 950, 966, 4800, 4900}
 
     ''' <summary>
-    ''' Accepts four dot-separated octets, each 0 to 255, such as 192.168.1.10. IsMatch succeeds if
-    ''' any part of the text matches.
+    ''' Accepts four dot-separated octets, each 0 to 255, such as 192.168.1.10. The whole text must
+    ''' match, so an extra dotted part before or after the address is refused.
     ''' </summary>
-    Private ReadOnly ipaddressRegex As Regex = New Regex("\b((25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)(\.|$)){4}\b")
+    Private ReadOnly ipaddressRegex As Regex = New Regex("^\b((25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)(\.|$)){4}\b$")
     Private ReadOnly list As New ObservableCollection(Of Results)
     ''' <summary>
     ''' One Ping instance serves every run. The timed chains call Send one step at a time, never two
@@ -419,6 +419,7 @@ Partial Public Class MainWindow
                 sock.Close()
                 result = True
             Else
+                sock.Close()
                 result = False
             End If
         End If
