@@ -86,7 +86,7 @@ Partial Public Class MainWindow
                                                                                 ' The 4800 row is added as SENT here. Its Result is
                                                                                 ' not listed, because IsPortOpen posts its own
                                                                                 ' RECEIVED or NO REPLY row about 250 ms later.
-                                                                                ProcessStart("4800", "SENT")
+                                                                                AddStatusToList("4800", "SENT")
                                                                                 Result = IsPortOpen(currIP, ports(3))
 
                                                                                 ExecuteAfter(Sub()
@@ -98,7 +98,7 @@ Partial Public Class MainWindow
                                                                                                  Dim matchPattern As Regex = New Regex("([A-Z])([a-z]*)")
 
                                                                                                  OutputAdd(String.Format("Pinging - {0}", currIP))
-                                                                                                 ProcessStart("PING", "SENT")
+                                                                                                 AddStatusToList("PING", "SENT")
 
                                                                                                  ExecuteAfter(Sub()
                                                                                                                   ' Send blocks this timer thread until a reply
@@ -205,7 +205,7 @@ Partial Public Class MainWindow
                              ' connect.
                              If port = 4800 Then
                                  OutputAdd(String.Format("Sending Bytes: UDP Port 4800"))
-                                 ProcessStart("4800", "SENT")
+                                 AddStatusToList("4800", "SENT")
                              Else
                                  OutputAdd(String.Format("Connect: TCP Port {0}", port))
 
@@ -271,7 +271,7 @@ Partial Public Class MainWindow
         ConsoleHeaderMessage(String.Format("IP Address - {0}", IpToCheck.Text))
 
         OutputAdd(String.Format("Pinging - {0}", currIP))
-        ProcessStart("PING", "SENT")
+        AddStatusToList("PING", "SENT")
 
         ' The Try covers only scheduling. The pings run later on timer threads, outside it.
         Try
@@ -385,10 +385,10 @@ Partial Public Class MainWindow
                                      ' reply shorter than 20 bytes throws here and is shown as no
                                      ' reply.
                                      OutputAdd(String.Format("Received Bytes: MOXA MAC Address - {0}:{1}:{2}:{3}:{4}:{5}", slicedstring(14), slicedstring(15), slicedstring(16), slicedstring(17), slicedstring(18), slicedstring(19)))
-                                     ProcessStart("4800", "RECEIVED")
+                                     AddStatusToList("4800", "RECEIVED")
                                  Catch ex As Exception
                                      OutputAdd(String.Format("Received Bytes: ERROR! No packets received."))
-                                     ProcessStart("4800", "NO REPLY")
+                                     AddStatusToList("4800", "NO REPLY")
                                  End Try
                              End Sub, 250)
 
@@ -403,7 +403,7 @@ Partial Public Class MainWindow
                 End If
                 ExecuteAfter(Sub()
                                  OutputAdd(String.Format("Received Bytes: ERROR! No packets received."))
-                                 ProcessStart("4800", "NO REPLY")
+                                 AddStatusToList("4800", "NO REPLY")
                              End Sub, 250)
                 result = False
             End Try
@@ -464,10 +464,10 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Adds a row with a free status text, such as SENT for port 4800 or the ping request.
     ''' </summary>
-    Private Sub ProcessStart(ByVal test As String, ByVal status As String)
+    Private Sub AddStatusToList(ByVal test As String, ByVal status As String)
         ' Make sure this is running on UI thread
         If Not Dispatcher.CheckAccess Then
-            Dispatcher.BeginInvoke(New System.Action(Of String, String)(AddressOf ProcessStart), test, status)
+            Dispatcher.BeginInvoke(New System.Action(Of String, String)(AddressOf AddStatusToList), test, status)
             Exit Sub
         End If
 
@@ -566,9 +566,9 @@ Partial Public Class MainWindow
         ComboBox1.SelectedIndex = 0
         PortInfo.ToolTip = My.Resources.PortTooltip
 
-        Dim assembly As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName.Version
+        Dim assemblyVersion As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName.Version
 
-        Me.Title = "MOXA Port Test v" & assembly.ToString.Substring(0, 5)
+        Me.Title = "MOXA Port Test v" & assemblyVersion.ToString.Substring(0, 5)
     End Sub
 
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' This window's members and handlers are in the partial class in Button_Click.vb.
+''' This window's members and handlers are in the partial class in MainWindow.vb.
 ''' </summary>
 Class MainWindow 
 End Class
