@@ -61,7 +61,7 @@ Partial Public Class MainWindow
             ConsoleHeaderMessage(String.Format("IP Address - {0}", IpToCheck.Text))
             ' Captures the address now, so every delayed step tests the address the run started
             ' with.
-            Dim currIP As String = IpToCheck.Text & ""
+            Dim currIP As String = IpToCheck.Text
 
             ' Each step runs on a timer thread 1000 ms after the step before scheduled it. The
             ' steps therefore run strictly in order: three TCP ports, UDP 4800, TCP 4900, then
@@ -82,7 +82,7 @@ Partial Public Class MainWindow
                                                                AddToList(ports(2).ToString, Result)
 
                                                                ExecuteAfter(Sub()
-                                                                                OutputAdd(String.Format("Sending Bytes: UDP Port 4800"))
+                                                                                OutputAdd("Sending Bytes: UDP Port 4800")
                                                                                 ' The 4800 row is added as SENT here. Its Result is
                                                                                 ' not listed, because IsPortOpen posts its own
                                                                                 ' RECEIVED or NO REPLY row about 250 ms later.
@@ -180,7 +180,7 @@ Partial Public Class MainWindow
         output.Items.Clear()
         ButtonEnabled(False)
 
-        Dim curr As String = IpToCheck.Text & ""
+        Dim curr As String = IpToCheck.Text
 
 
             ConsoleHeaderMessage(String.Format("IP Address - {0}", IpToCheck.Text))
@@ -204,7 +204,7 @@ Partial Public Class MainWindow
                              ' Port 4800 is reported as a sent UDP packet rather than a TCP
                              ' connect.
                              If port = 4800 Then
-                                 OutputAdd(String.Format("Sending Bytes: UDP Port 4800"))
+                                 OutputAdd("Sending Bytes: UDP Port 4800")
                                  AddStatusToList("4800", "SENT")
                              Else
                                  OutputAdd(String.Format("Connect: TCP Port {0}", port))
@@ -215,7 +215,7 @@ Partial Public Class MainWindow
                              ' For 4800 the SENT row and the reply row posted by IsPortOpen take
                              ' the place of an OPEN or CLOSED row.
                              If port <> 4800 Then
-                                 AddToList(String.Format("{0}", port.ToString), Result)
+                                 AddToList(port.ToString, Result)
                              End If
 
                              ButtonEnabled(True)
@@ -251,7 +251,7 @@ Partial Public Class MainWindow
 
     Private Sub NetworkConnection_Click(sender As Object, e As RoutedEventArgs) Handles NetworkConnection.Click
         ' Read before validation, but only used after both checks pass.
-        Dim currIP As String = IpToCheck.Text & ""
+        Dim currIP As String = IpToCheck.Text
         Dim stripped As String
         Dim matchPattern As Regex = New Regex("([A-Z])([a-z]*)")
 
@@ -362,7 +362,7 @@ Partial Public Class MainWindow
                 ' another process holds that port, the constructor throws and the run reports no
                 ' reply.
                 udpclient = New UdpClient(4800, AddressFamily.InterNetwork)
-                Dim data As [Byte]() = {1, 0, 0, 8, 0, 0, 0, 0}
+                Dim data As Byte() = {1, 0, 0, 8, 0, 0, 0, 0}
                 ' Parse needs a numeric address. A host name throws here and ends up as NO REPLY.
                 Dim iep As IPEndPoint = New IPEndPoint(IPAddress.Parse(Host), 4800)
                 Dim slicedstring As String()
@@ -387,7 +387,7 @@ Partial Public Class MainWindow
                                      OutputAdd(String.Format("Received Bytes: MOXA MAC Address - {0}:{1}:{2}:{3}:{4}:{5}", slicedstring(14), slicedstring(15), slicedstring(16), slicedstring(17), slicedstring(18), slicedstring(19)))
                                      AddStatusToList("4800", "RECEIVED")
                                  Catch ex As Exception
-                                     OutputAdd(String.Format("Received Bytes: ERROR! No packets received."))
+                                     OutputAdd("Received Bytes: ERROR! No packets received.")
                                      AddStatusToList("4800", "NO REPLY")
                                  End Try
                              End Sub, 250)
@@ -402,7 +402,7 @@ Partial Public Class MainWindow
                     udpclient.Close()
                 End If
                 ExecuteAfter(Sub()
-                                 OutputAdd(String.Format("Received Bytes: ERROR! No packets received."))
+                                 OutputAdd("Received Bytes: ERROR! No packets received.")
                                  AddStatusToList("4800", "NO REPLY")
                              End Sub, 250)
                 result = False
@@ -535,7 +535,7 @@ Partial Public Class MainWindow
         If element Is Nothing Then
             Return Nothing
         End If
-        If element.[GetType]() Is type Then
+        If element.GetType() Is type Then
             Return element
         End If
         Dim foundElement As Visual = Nothing
